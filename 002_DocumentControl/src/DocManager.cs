@@ -602,8 +602,11 @@ namespace DocumentControl
 
 			SelectedText = richTextBox1.SelectedText;																			  
 			
-			pos = richTextBox1.Find(SelectedText);
-			richTextBox1.Find(SelectedText,pos+SelectedText.Length,RichTextBoxFinds.WholeWord);
+			if (SelectedText.Length != 0)
+			{
+				pos = richTextBox1.Find(SelectedText);
+				richTextBox1.Find(SelectedText,pos+SelectedText.Length,RichTextBoxFinds.WholeWord);
+			}
 			// Strips one trailing newline, which a paragraph selection in the rich text box can
 			// include, before the text is passed to Word.
 			if (SelectedText.EndsWith("\n")) 
@@ -727,7 +730,10 @@ namespace DocumentControl
 					if (!hasError) 
 					{
 						walkTree(DocManageRoot);
-						All_Documents.Nodes.Add(Books);
+						if (Books != null)
+						{
+							All_Documents.Nodes.Add(Books);
+						}
 						treeView1.Nodes.Add(All_Documents);
 						String FileName = "";
 						OpenWord(FileName);
@@ -1015,6 +1021,7 @@ namespace DocumentControl
 				try
 				{
 					InBox inbox1 = new InBox();
+					btnAddSub_Click(sender,e);
 					inbox1.LableString = "Enter Page Name";
 					inbox1.strTextInput = this.PageName;
 					inbox1.ShowDialog();
@@ -1120,6 +1127,7 @@ namespace DocumentControl
 						break;
 
 					case 2 :
+					case 9 :
 						//Chapter
 						try
 						{
@@ -1164,28 +1172,6 @@ namespace DocumentControl
 							MessageBox.Show("Error Deleting Page");						
 						}
 						break;
-
-					case 9 :
-						
-						//page
-
-						try
-						{
-							xPath = "//Book/Chapter[attribute::ChapterName = '" + treeView1.SelectedNode.Parent.Text + "']";
-							ChildToDel = MyDocXML.SelectSingleNode(xPath);
-							xPath = "//Page[attribute::PageName = '" + treeView1.SelectedNode.Text + "']";
-							PageDel = ChildToDel.SelectSingleNode(xPath);
-							PageDel.RemoveAll();
-							ParentOfNode = ChildToDel.ParentNode;
-							ChildToDel.RemoveChild(PageDel);						
-							treeView1.SelectedNode.Remove();
-						}
-						catch(Exception)
-						{
-							MessageBox.Show("Error Deleting Page");						
-						}
-                        break;
-					    
 
 					case 10 :
 						//Book
@@ -1414,7 +1400,7 @@ namespace DocumentControl
 				
 				this.reName_Node(this.treeView1.SelectedNode);
 
-				jt.Save();
+				mnuSave_Click(sender,e);
 			}
 		}
 
@@ -1518,6 +1504,7 @@ namespace DocumentControl
 				switch (treeView1.SelectedNode.ImageIndex)
 				{
 					case 1 :
+					case 10 :
 						//Catagory
 						string xPath = "//Books/Book[attribute::BookName = '" + treeView1.SelectedNode.Text + "']";
 						nodeToExplode = MyDocXML.SelectSingleNode(xPath);
@@ -1587,16 +1574,17 @@ namespace DocumentControl
 			{
 				Directory.CreateDirectory(thisDir + "\\Exported");
 			}
-			// Only a book with image 1 (expanded) or a chapter with image 2 can be exported. Other
-			// types, including collapsed books and chapters with image 9, fall through to the
-			// message.
+			// Only a book (image 1 or 10) or a chapter (image 2 or 9) can be exported. Other types
+			// fall through to the message.
 			switch (workNode.ImageIndex)
 			{
 				case 1 :
+				case 10 :
 					stripChap = DocManageXMLHandler.FindBook(workNode.Text);
 					break;
 
 				case 2 :
+				case 9 :
 					stripChap = DocManageXMLHandler.FindChapter(workNode.Text);
 					break;
 
@@ -1950,6 +1938,7 @@ namespace DocumentControl
 					break;
 
 				case 2 : 
+				case 9 :
 					this.toolBar1.Buttons[3].Enabled = true;
 					this.toolBar1.Buttons[2].Enabled = false;
 					break;
@@ -1999,6 +1988,7 @@ namespace DocumentControl
 			switch (treeView1.SelectedNode.ImageIndex)
 			{
 				case 1 :
+				case 10 :
 					selectedNode = DocManageXMLHandler.FindBook(this.Current_Selected_Node_Text);
 					break;
 				case 2 :
@@ -2114,6 +2104,7 @@ namespace DocumentControl
 			switch (treeView1.SelectedNode.ImageIndex)
 			{
 				case 1 :
+				case 10 :
 					changeAttrib = DocManageXMLHandler.FindBook(this.Current_Selected_Node_Text);
 					break;
 				case 2 :
