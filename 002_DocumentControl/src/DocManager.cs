@@ -710,6 +710,7 @@ namespace DocumentControl
 								MessageBox.Show("This trial has expired!", "Expired", MessageBoxButtons.OK);
 								hasError = true;
 								this.Close();
+								return;
 							}
 							else
 							{

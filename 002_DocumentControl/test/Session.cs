@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using System.Xml;
 using Xunit;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
@@ -30,6 +31,8 @@ namespace DocumentControl.Tests
 		public Session(int uses = 440, bool start = true)
 		{
 			Directory.CreateDirectory(Folder);
+			// Mono's file dialog opens on the desktop folder, and says so when there is none.
+			Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory));
 			Directory.SetCurrentDirectory(Folder);
 			Doc = Path.Combine(Folder, "plan.doc");
 			File.WriteAllText(Doc, "Roads and bridges of the north");
@@ -60,6 +63,16 @@ namespace DocumentControl.Tests
 		public ToolBar Tools { get { return Window.Controls.OfType<ToolBar>().Single(); } }
 		public string Saved { get { return File.ReadAllText(Path.Combine(Folder, "DocManage.idm")); } }
 
+		public XmlDocument Xml
+		{
+			get
+			{
+				XmlDocument xml = new XmlDocument();
+				xml.Load(Path.Combine(Folder, "DocManage.idm"));
+				return xml;
+			}
+		}
+
 		/// <summary>The node at the path of texts below the tree's top, as "All Books/Plans/Roads".</summary>
 		public TreeNode Node(string path)
 		{
@@ -83,10 +96,15 @@ namespace DocumentControl.Tests
 			Raise(Tree, "OnClick", EventArgs.Empty);
 		}
 
-		public MenuItem Menu(string top, string item)
+		/// <summary>The menu item at the path of texts, as "File/Open/Word Doc".</summary>
+		public MenuItem Menu(string path)
 		{
-			MenuItem menu = Window.Menu.MenuItems.Cast<MenuItem>().Single(m => m.Text.Replace("&", "") == top);
-			return menu.MenuItems.Cast<MenuItem>().First(m => m.Text.Replace("&", "") == item);
+			Menu menu = Window.Menu;
+			foreach (string text in path.Split('/'))
+			{
+				menu = menu.MenuItems.Cast<MenuItem>().First(m => m.Text.Replace("&", "") == text);
+			}
+			return (MenuItem)menu;
 		}
 
 		/// <summary>Runs the action, answering the dialogs it opens with the given steps in turn.</summary>
@@ -96,17 +114,25 @@ namespace DocumentControl.Tests
 			{
 				answers.Enqueue(step);
 			}
+			// Mono shows the same file dialog form each time.
+			handled.Clear();
 			action();
-			for (int i = 0; i < 5; i++)
+			for (int i = 0; i < 100 && (i < 5 || answers.Count > 0); i++)
 			{
 				Application.DoEvents();
+				System.Threading.Thread.Sleep(10);
 			}
 			Assert.Empty(answers);
 		}
 
-		public void Pick(string menuTop, string menuItem, params Action<Form>[] steps)
+		public void Pick(string path, params Action<Form>[] steps)
 		{
-			Do(() => Menu(menuTop, menuItem).PerformClick(), steps);
+			Do(() => Menu(path).PerformClick(), steps);
+		}
+
+		public void Popup(string item, params Action<Form>[] steps)
+		{
+			Do(() => Tree.ContextMenu.MenuItems.Cast<MenuItem>().First(m => m.Text.Replace("&", "") == item).PerformClick(), steps);
 		}
 
 		public void Tool(int index, params Action<Form>[] steps)
@@ -169,6 +195,22 @@ namespace DocumentControl.Tests
 			};
 		}
 
+		/// <summary>Records the texts of the form's labels, text boxes and list rows, and closes it.</summary>
+		public static Action<Form> Read(List<string> texts)
+		{
+			return form =>
+			{
+				texts.Add(form.Text);
+				texts.AddRange(All(form).Where(c => c is Label || c is TextBox).Select(c => c.Text));
+				foreach (ListView list in All(form).OfType<ListView>())
+				{
+					texts.Add(string.Join("|", list.Columns.Cast<ColumnHeader>().Select(c => c.Text)));
+					texts.AddRange(list.Items.Cast<ListViewItem>().Select(i => i.SubItems[0].Text + "|" + i.SubItems[1].Text));
+				}
+				form.Close();
+			};
+		}
+
 		/// <summary>Answers a file dialog with the given file.</summary>
 		public static Action<Form> Open(string path)
 		{
@@ -182,9 +224,9 @@ namespace DocumentControl.Tests
 		public void Dispose()
 		{
 			timer.Dispose();
-			if (Window != null && !Window.IsDisposed)
+			foreach (Form form in Application.OpenForms.Cast<Form>().ToList())
 			{
-				Window.Dispose();
+				form.Dispose();
 			}
 			Directory.SetCurrentDirectory(oldFolder);
 			Directory.Delete(Folder, true);
