@@ -24,6 +24,18 @@ namespace DocumentControl.Tests
 		}
 
 		[Fact]
+		public void StartOnTheShippedStoreShowsNoBooksAndCountsTheUse()
+		{
+			using (Session s = new Session(440, false))
+			{
+				File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DocManage.idm"), "DocManage.idm", true);
+				s.Start();
+				Assert.Equal(0, s.Node("All Books").Nodes.Count);
+				Assert.Contains("v=\"433\"", s.Saved);
+			}
+		}
+
+		[Fact]
 		public void StartAtTheExpiredCountSaysSoAndCloses()
 		{
 			using (Session s = new Session(452))
@@ -56,12 +68,12 @@ namespace DocumentControl.Tests
 				s.Tool(1);
 				Assert.True(File.Exists(s.Doc));
 
-				s.Select("All Books/Plans/Roads");
-				s.Node("All Books/Plans/Roads").BeginEdit();
-				Session.All(s.Tree).OfType<TextBox>().Single().Text = "Streets";
-				s.Node("All Books/Plans/Roads").EndEdit(false);
+				s.Select("All Books/Plans");
+				s.Tree.SelectedNode.BeginEdit();
+				Session.All(s.Tree).OfType<TextBox>().Single().Text = "Travel";
+				s.Tree.SelectedNode.EndEdit(false);
 				s.Pick("File/Save");
-				Assert.Contains("ChapterName=\"Streets\"", s.Saved);
+				Assert.Contains("BookName=\"Travel\"", s.Saved);
 			}
 		}
 
@@ -144,6 +156,7 @@ namespace DocumentControl.Tests
 				Assert.DoesNotContain("Bridge", s.Saved);
 
 				s.Select("All Books/Plans/Roads");
+				s.Pick("Add/Information", Session.Type("Owner", "Ann"));
 				s.Pick("Edit/Delete", Session.Click("Yes"));
 				Assert.Null(s.Node("All Books/Plans/Roads"));
 				Assert.DoesNotContain("Roads", s.Saved);

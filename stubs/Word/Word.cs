@@ -62,7 +62,7 @@ namespace Word
 				Check();
 				return activeDocument;
 			}
-			set
+			internal set
 			{
 				activeDocument = value;
 			}
@@ -82,7 +82,7 @@ namespace Word
 				}
 				return selection;
 			}
-			set
+			internal set
 			{
 				selection = value;
 			}
