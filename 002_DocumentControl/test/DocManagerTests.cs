@@ -30,7 +30,7 @@ namespace DocumentControl.Tests
 			{
 				File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DocManage.idm"), "DocManage.idm", true);
 				s.Start();
-				Assert.Equal(0, s.Node("All Books").Nodes.Count);
+				Assert.Empty(s.Node("All Books").Nodes);
 				Assert.Contains("v=\"433\"", s.Saved);
 			}
 		}
@@ -226,7 +226,7 @@ namespace DocumentControl.Tests
 				Assert.Equal("Chapter name error!", s.Seen.Last());
 				s.Select("All Books/Plans");
 				s.Tool(2, Session.Type(""));
-				Assert.Equal(1, s.Node("All Books/Plans").Nodes.Count);
+				Assert.Single(s.Node("All Books/Plans").Nodes);
 				Assert.Equal(saved, s.Saved);
 			}
 		}
