@@ -117,7 +117,7 @@ namespace DocumentControl.Tests
 			// Mono shows the same file dialog form each time.
 			handled.Clear();
 			action();
-			for (int i = 0; i < 100 && (i < 5 || answers.Count > 0); i++)
+			for (int i = 0; i < 300 && (i < 5 || answers.Count > 0); i++)
 			{
 				Application.DoEvents();
 				System.Threading.Thread.Sleep(10);
