@@ -151,6 +151,11 @@ namespace galralia
                 // with no attributes makes this index throw.
                 NewPageName.Value = curchildNode.Attributes[0].Value;
                 NewPageForNewChapterTag.Attributes.Append(NewPageName);
+                // Page delete finds a page by its PageNameDelete, so an exported page keeps it.
+                if (curchildNode.Attributes["PageNameDelete"] != null)
+                {
+                    NewPageForNewChapterTag.SetAttribute("PageNameDelete", curchildNode.Attributes["PageNameDelete"].Value);
+                }
                 NewChapterTag.AppendChild(NewPageForNewChapterTag);
             }
 

@@ -678,7 +678,6 @@ namespace DocumentControl
 							sndChar + rnd.Next().ToString().Substring(1,2) + "-" +
 							thrChar + rnd.Next().ToString().Substring(1,2);
 						
-						The_licensing = new Licensing();
 						this.mnuLicensing.Visible = true;
 						// Forces the sum below to be non-zero, so a missing licence file always
 						// takes the trial path.
@@ -714,6 +713,7 @@ namespace DocumentControl
 							}
 							else
 							{
+								The_licensing = new Licensing();
 								The_licensing.UsesRemaining = root.Attributes["v"].Value;
 								MessageBox.Show("This is a trial version.", "Trial Version", MessageBoxButtons.OK, MessageBoxIcon.Warning);
 								// The counter is raised by one per start and written back by the
@@ -1297,10 +1297,14 @@ namespace DocumentControl
 				{
 					try
 					{					
-						// Asks Word for the bookmark's text, then finds that text in the rich text
-						// box and scrolls to it.
+						// Asks Word for the bookmark's text, then finds and selects that text in the
+						// rich text box and scrolls to it.
 						object name = jt.FindBookMark(CurrentBookMark,0);
-						richTextBox1.Find((string)name,0,RichTextBoxFinds.None);
+						int found = richTextBox1.Find((string)name,0,RichTextBoxFinds.None);
+						if (found != -1)
+						{
+							richTextBox1.Select(found,((string)name).Length);
+						}
 						this.richTextBox1.Focus();
 						this.richTextBox1.ScrollToCaret();
 						
@@ -1993,6 +1997,7 @@ namespace DocumentControl
 					selectedNode = DocManageXMLHandler.FindBook(this.Current_Selected_Node_Text);
 					break;
 				case 2 :
+				case 9 :
 					selectedNode = DocManageXMLHandler.FindChapter(this.Current_Selected_Node_Text);
 					break;
 				case 3 :
@@ -2109,6 +2114,7 @@ namespace DocumentControl
 					changeAttrib = DocManageXMLHandler.FindBook(this.Current_Selected_Node_Text);
 					break;
 				case 2 :
+				case 9 :
 					changeAttrib = DocManageXMLHandler.FindChapter(this.Current_Selected_Node_Text);
 					break;
 				case 3 :

@@ -24,12 +24,14 @@ namespace DocumentControl.Tests
 		}
 
 		[Fact]
-		public void StartOnTheShippedStoreShowsNoBooksAndCountsTheUse()
+		public void StartOnTheShippedStoreWithALicenceThatDoesNotFitIsATrialThatShowsNoBooksAndCountsTheUse()
 		{
 			using (Session s = new Session(440, false))
 			{
 				File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DocManage.idm"), "DocManage.idm", true);
+				File.WriteAllText("DocManager.lic", "12;34;56");
 				s.Start();
+				Assert.Equal(new[] { "This is a trial version." }, s.Seen);
 				Assert.Empty(s.Node("All Books").Nodes);
 				Assert.Contains("v=\"433\"", s.Saved);
 			}
@@ -72,8 +74,14 @@ namespace DocumentControl.Tests
 				s.Tree.SelectedNode.BeginEdit();
 				Session.All(s.Tree).OfType<TextBox>().Single().Text = "Travel";
 				s.Tree.SelectedNode.EndEdit(false);
+				s.Select("All Books/Travel/Roads");
+				s.Pick("Add/Information", Session.Type("Owner", "Ann"));
+				s.Tree.SelectedNode.BeginEdit();
+				Session.All(s.Tree).OfType<TextBox>().Single().Text = "Streets";
+				s.Tree.SelectedNode.EndEdit(false);
 				s.Pick("File/Save");
 				Assert.Contains("BookName=\"Travel\"", s.Saved);
+				Assert.Contains("ChapterName=\"Streets\"", s.Saved);
 			}
 		}
 
@@ -109,12 +117,12 @@ namespace DocumentControl.Tests
 				s.Select("All Books");
 				s.Pick("File/Import", Session.Open(Path.Combine(exported, "Plans.xml")));
 				Assert.Equal(2, s.Node("All Books").Nodes.Cast<TreeNode>().Count(n => n.Text == "Plans" && n.Nodes[0].Nodes[0].Text == "Bridge"));
-				Assert.Equal(2, s.Xml.SelectNodes("//Book[@BookName='Plans']/Chapter[@ChapterName='Roads']/Page[@PageName='Bridge']").Count);
+				Assert.Equal(2, s.Xml.SelectNodes("//Book[@BookName='Plans']/Chapter[@ChapterName='Roads']/Page[@PageNameDelete='BridgeBM1']").Count);
 
 				s.Select("All Books/Plans");
 				s.Pick("File/Import", Session.Open(Path.Combine(exported, "Roads.xml")));
 				Assert.Equal(2, s.Tree.SelectedNode.Nodes.Cast<TreeNode>().Count(n => n.Text == "Roads"));
-				Assert.Equal(3, s.Xml.SelectNodes("//Book[@BookName='Plans']/Chapter[@ChapterName='Roads']/Page[@PageName='Bridge']").Count);
+				Assert.Equal(3, s.Xml.SelectNodes("//Book[@BookName='Plans']/Chapter[@ChapterName='Roads']/Page[@PageNameDelete='BridgeBM1']").Count);
 
 				s.Pick("File/Import", Session.Open(Path.Combine(exported, "Plans.xml")), Session.Click("OK"));
 				Assert.Equal("Wrong type to import into", s.Seen.Last());
@@ -134,7 +142,7 @@ namespace DocumentControl.Tests
 		}
 
 		[Fact]
-		public void ChangeNameRenamesTheBookInTheStore()
+		public void ChangeNameRenamesTheBookAndAChapterWithInformationInTheStore()
 		{
 			using (Session s = new Session())
 			{
@@ -142,6 +150,11 @@ namespace DocumentControl.Tests
 				s.Pick("Edit/Change Name", Session.Type("Travel"));
 				Assert.NotNull(s.Node("All Books/Travel/Roads"));
 				Assert.Contains("BookName=\"Travel\"", s.Saved);
+
+				s.Select("All Books/Travel/Roads");
+				s.Pick("Add/Information", Session.Type("Owner", "Ann"));
+				s.Pick("Edit/Change Name", Session.Type("Streets"));
+				Assert.Contains("ChapterName=\"Streets\"", s.Saved);
 			}
 		}
 
@@ -260,16 +273,19 @@ namespace DocumentControl.Tests
 		}
 
 		[Fact]
-		public void OpenDocAndDoubleClickShowThePageText()
+		public void OpenDocAndDoubleClickShowAndMarkThePageText()
 		{
 			using (Session s = new Session())
 			{
 				s.Select("All Books/Plans/Roads/Bridge");
 				s.Popup("Open Doc");
 				Assert.Equal("Roads and bridges of the north", s.Text.Text);
+				Assert.Equal("bridges", s.Text.SelectedText);
 
+				s.Text.Select(0, 0);
 				s.Do(() => Session.Raise(s.Tree, "OnDoubleClick", EventArgs.Empty));
 				Assert.Equal("Document Manager - " + s.Doc, s.Window.Text);
+				Assert.Equal("bridges", s.Text.SelectedText);
 			}
 		}
 

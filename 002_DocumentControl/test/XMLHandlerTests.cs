@@ -35,7 +35,7 @@ namespace DocumentControl.Tests
 			XmlNode book = handler.CreateNewBook(exported.FirstChild);
 
 			Assert.Same(handler.MyXMLDoc, book.OwnerDocument);
-			Assert.Equal("<Book BookName=\"Plans\"><Chapter ChapterName=\"Roads\"><Page PageName=\"Bridge\"><Document_Path>plan.doc</Document_Path><BookMark>BM1</BookMark></Page></Chapter></Book>", book.OuterXml);
+			Assert.Equal("<Book BookName=\"Plans\"><Chapter ChapterName=\"Roads\"><Page PageName=\"Bridge\" PageNameDelete=\"BridgeBM1\"><Document_Path>plan.doc</Document_Path><BookMark>BM1</BookMark></Page></Chapter></Book>", book.OuterXml);
 		}
 	}
 }
