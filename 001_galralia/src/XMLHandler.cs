@@ -61,17 +61,27 @@ namespace galralia
         /// <returns></returns>
         public System.Xml.XmlNode FindBook(string CurrentNodeName)
         {
-            // A name containing a single quote returns null with no search, because the XPath
-            // below wraps the name in single quotes and a quote inside it would end the literal
-            // early.
-            if(CurrentNodeName != null && CurrentNodeName.IndexOf('\'') >= 0)
-            {
-                return null;
-            }
-
             //      The Book Name would be the attribute of the Book tag
-            string xPath = "//Books/Book[attribute::BookName = '" + CurrentNodeName + "']";
+            string xPath = "//Books/Book[attribute::BookName = " + XPathLiteral(CurrentNodeName) + "]";
             return MyXMLDoc.SelectSingleNode(xPath);
+        }
+
+        /// <summary>
+        /// Gives the name as an XPath string literal, so that a quote in the name cannot end the
+        /// literal early. A name holding both kinds of quote is joined with concat(); no name
+        /// gives ''.
+        /// </summary>
+        public string XPathLiteral(string Name)
+        {
+            if (Name == null || Name.IndexOf('\'') < 0)
+            {
+                return "'" + Name + "'";
+            }
+            if (Name.IndexOf('"') < 0)
+            {
+                return "\"" + Name + "\"";
+            }
+            return "concat('" + Name.Replace("'", "', \"'\", '") + "')";
         }
 
         /// <summary>
@@ -80,19 +90,9 @@ namespace galralia
         /// <param name="CurrentNodeName">The Current Selected Chapter Name</param>
         public XmlNode FindChapter(string CurrentNodeName)
         {
-            // Splitting on the quote yields more than one piece only when the name contains a
-            // quote. Such names return null, as in FindBook, so they never reach the single-quoted
-            // XPath literal.
-            string [] checkqoute = CurrentNodeName.Split("'".ToCharArray());
-            if(checkqoute.Length > 1)
-            {
-                return null;
-            }
-            
-            
             //Return the XmlNode of the chapter tag, but retrieve the
             //desired page in the objSelectedChapter_Event
-            string xPath = "//Book/Chapter[attribute::ChapterName = '" + CurrentNodeName + "']";
+            string xPath = "//Book/Chapter[attribute::ChapterName = " + XPathLiteral(CurrentNodeName) + "]";
 
             return MyXMLDoc.SelectSingleNode(xPath);
         }

@@ -536,7 +536,7 @@ namespace DocumentControl
 			// Looks up the chapter by the text of the node saved in PageNode by mnuPage_Click. If
 			// two books hold chapters with the same name, the first match in document order is
 			// used.
-			string xPath = "//Book/Chapter[attribute::ChapterName = '" +PageNode.Text+ "']";
+			string xPath = "//Book/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(PageNode.Text) + "]";
 			BookMarkNo = BookMarkNo + 1;
 			string strBookMark ;					
 			
@@ -590,6 +590,7 @@ namespace DocumentControl
 			catch (Exception e1)
 			{
 				string errorMsg = e1.Message;
+				MessageBox.Show(errorMsg,"Error",MessageBoxButtons.OK,MessageBoxIcon.Error);
 			}								   
 	  
 		}
@@ -754,6 +755,7 @@ namespace DocumentControl
 				// disabled.
 				if (Books == null)
 				{
+					All_Documents = new TreeNode("All Books",0,0);
 					this.treeView1.Nodes.Add(All_Documents);
 
 					String FileName = "";
@@ -912,7 +914,7 @@ namespace DocumentControl
 		private void mnuChapter_Click(object sender, System.EventArgs e)
 		{
 			TreeNode Book_Selected_Node = treeView1.SelectedNode;
-			string xPath = "//Books/Book[attribute::BookName = '" + Book_Selected_Node.Text + "']";
+			string xPath = "//Books/Book[attribute::BookName = " + DocManageXMLHandler.XPathLiteral(Book_Selected_Node.Text) + "]";
 			TreeNode listNode = treeView1.SelectedNode;
 
 			if (CheckTreePosition(2,listNode))
@@ -931,7 +933,7 @@ namespace DocumentControl
 						if (FindNode != null)
 						{
 
-							xPath = "/Chapter[attribute::ChapterName = '" + xChapterName + "']";
+							xPath = "/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(xChapterName) + "]";
 							XmlNode ChapNode = DocManageXMLHandler.FindChapter(xChapterName);
 							if (ChapNode == null)
 							{
@@ -953,11 +955,14 @@ namespace DocumentControl
 							else
 							{
 								MessageBox.Show("Chapter name error!","Syntax Error",MessageBoxButtons.OK,MessageBoxIcon.Warning);			
-								foreach (TreeNode crawl_node in treeView1.Nodes)
+								foreach (TreeNode crawl_book in All_Documents.Nodes)
 								{
-									if (crawl_node.Text == xChapterName)
+									foreach (TreeNode crawl_node in crawl_book.Nodes)
 									{
-										treeView1.SelectedNode = crawl_node;
+										if (crawl_node.Text == xChapterName)
+										{
+											treeView1.SelectedNode = crawl_node;
+										}
 									}
 								}
 							}
@@ -1112,7 +1117,7 @@ namespace DocumentControl
 						//Catagory
 						try
 						{			  
-							xPath = "//Books/Book[attribute::BookName = '" + treeView1.SelectedNode.Text + "']";
+							xPath = "//Books/Book[attribute::BookName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 					
 							ChildToDel = MyDocXML.SelectSingleNode(xPath);
 
@@ -1132,7 +1137,7 @@ namespace DocumentControl
 						//Chapter
 						try
 						{
-							xPath = "//Book/Chapter[attribute::ChapterName = '" + treeView1.SelectedNode.Text + "']";
+							xPath = "//Book/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 							ChildToDel = MyDocXML.SelectSingleNode(xPath);
 					
 							// Child pages are detached before the chapter itself is removed from
@@ -1157,12 +1162,12 @@ namespace DocumentControl
 
 						try
 						{
-							xPath = "//Book/Chapter[attribute::ChapterName = '" + treeView1.SelectedNode.Parent.Text + "']";
+							xPath = "//Book/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Parent.Text) + "]";
 							ChildToDel = MyDocXML.SelectSingleNode(xPath);
 							xPageName = CurrentBookMark;
 							// Matches the PageNameDelete attribute, which is the node text plus
 							// the bookmark taken from the Tag on selection.
-							xPath = "//Page[attribute::PageNameDelete = '" + treeView1.SelectedNode.Text+ xPageName + "']";
+							xPath = "//Page[attribute::PageNameDelete = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text+ xPageName) + "]";
 							PageDel = ChildToDel.SelectSingleNode(xPath);
 							ParentOfNode = ChildToDel.ParentNode;
 							ChildToDel.RemoveChild(PageDel);						
@@ -1178,7 +1183,7 @@ namespace DocumentControl
 						//Book
 						try
 						{
-							xPath = "//Books/Book[attribute::BookName = '" + treeView1.SelectedNode.Text + "']";
+							xPath = "//Books/Book[attribute::BookName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 					
 							ChildToDel = MyDocXML.SelectSingleNode(xPath);
 							ParentOfNode = ChildToDel.ParentNode;
@@ -1299,7 +1304,8 @@ namespace DocumentControl
 					{					
 						// Asks Word for the bookmark's text, then finds and selects that text in the
 						// rich text box and scrolls to it.
-						object name = jt.FindBookMark(CurrentBookMark,0);
+						int foundAt = 0;
+						object name = jt.FindBookMark(CurrentBookMark,ref foundAt);
 						int found = richTextBox1.Find((string)name,0,RichTextBoxFinds.None);
 						if (found != -1)
 						{
@@ -1392,9 +1398,6 @@ namespace DocumentControl
 			InBox inbox1 = new InBox();
 			inbox1.LableString = "Enter New Name";
 			inbox1.strTextInput = Book_Selected_Node.Text;
-			// The prompt ends up pre-filled with the last page name, because this overwrites the
-			// node text set on the line above.
-			inbox1.strTextInput = this.PageName;
 			inbox1.ShowDialog();
 			if (inbox1.Answ)
 			{
@@ -1511,27 +1514,27 @@ namespace DocumentControl
 					case 1 :
 					case 10 :
 						//Catagory
-						string xPath = "//Books/Book[attribute::BookName = '" + treeView1.SelectedNode.Text + "']";
+						string xPath = "//Books/Book[attribute::BookName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 						nodeToExplode = MyDocXML.SelectSingleNode(xPath);
 						ExplodedNode.NodeToExplode = nodeToExplode;
 						break;
 					case 2 :
 						//Chapter
-						xPath = "//Book/Chapter[attribute::ChapterName = '" + treeView1.SelectedNode.Text + "']";
+						xPath = "//Book/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 						nodeToExplode = MyDocXML.SelectSingleNode(xPath);
 						ExplodedNode.NodeToExplode = nodeToExplode;
 						break;
 					case 3 :
 						//page
-						xPath = "//Book/Chapter[attribute::ChapterName = '" + treeView1.SelectedNode.Parent.Text + "']";
+						xPath = "//Book/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Parent.Text) + "]";
 						nodeToExplode = MyDocXML.SelectSingleNode(xPath);
-						xPath = "//Page[attribute::PageName = '" + treeView1.SelectedNode.Text + "']";
+						xPath = ".//Page[attribute::PageName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 						XmlNode PageToexplode = nodeToExplode.SelectSingleNode(xPath);
-						ExplodedNode.NodeToExplode = nodeToExplode;
+						ExplodedNode.NodeToExplode = PageToexplode;
 						break;
 					case 9 :
 						//Chapter
-						xPath = "//Book/Chapter[attribute::ChapterName = '" + treeView1.SelectedNode.Text + "']";
+						xPath = "//Book/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 						nodeToExplode = MyDocXML.SelectSingleNode(xPath);
 						ExplodedNode.NodeToExplode = nodeToExplode;
 						break;
@@ -1709,7 +1712,7 @@ namespace DocumentControl
 				string Att_Name = newAttribform.InfoName;
 				string Att_Info = newAttribform.ActualInfo;
 				TreeNode SelectedNode = treeView1.SelectedNode;
-				string xPath = "//Book/Chapter[attribute::ChapterName = '" + treeView1.SelectedNode.Text + "']";
+				string xPath = "//Book/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text) + "]";
 				XmlNode FindNode = MyDocXML.SelectSingleNode(xPath);
 				XmlAttribute NewAttrib = MyDocXML.CreateAttribute(Att_Name);
 				NewAttrib.InnerText = Att_Info;

@@ -38,6 +38,19 @@ namespace DocumentControl.Tests
 		}
 
 		[Fact]
+		public void StartWithNoStoreShowsAnEmptyTree()
+		{
+			using (Session s = new Session(440, false))
+			{
+				File.Delete("DocManage.idm");
+				s.Window = new DocManager();
+				s.Do(() => s.Window.Show());
+				Assert.Empty(s.Seen);
+				Assert.Empty(s.Node("All Books").Nodes);
+			}
+		}
+
+		[Fact]
 		public void StartAtTheExpiredCountSaysSoAndCloses()
 		{
 			using (Session s = new Session(452))
@@ -224,6 +237,13 @@ namespace DocumentControl.Tests
 				s.Pick("Add/Chapter", Session.Type());
 				Assert.NotNull(s.Node("All Books/Plans/north"));
 				Assert.Contains("<Chapter ChapterName=\"north\" />", s.Saved);
+
+				s.Select("All Books");
+				s.Pick("Add/Book", Session.Type("Ann's"));
+				s.Select("All Books/Ann's");
+				s.Pick("Add/Chapter", Session.Type("Ann's Roads"));
+				Assert.NotNull(s.Node("All Books/Ann's/Ann's Roads"));
+				Assert.NotNull(s.Xml.SelectSingleNode("//Book[@BookName=\"Ann's\"]/Chapter[@ChapterName=\"Ann's Roads\"]"));
 			}
 		}
 

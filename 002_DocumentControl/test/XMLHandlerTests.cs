@@ -16,11 +16,15 @@ namespace DocumentControl.Tests
 		}
 
 		[Fact]
-		public void FindBookAndFindChapterFindByNameAndGiveNothingForAQuote()
+		public void FindBookAndFindChapterFindByNameAlsoWithQuotes()
 		{
 			XMLHandler handler = Handler();
 			Assert.Equal("Plans", handler.FindBook("Plans").Attributes["BookName"].Value);
 			Assert.Equal("Roads", handler.FindChapter("Roads").Attributes["ChapterName"].Value);
+			handler.FindBook("Plans").Attributes["BookName"].Value = "Ann's \"Plans\"";
+			handler.FindChapter("Roads").Attributes["ChapterName"].Value = "Ann's Roads";
+			Assert.NotNull(handler.FindBook("Ann's \"Plans\""));
+			Assert.NotNull(handler.FindChapter("Ann's Roads"));
 			Assert.Null(handler.FindBook("Plans' or '1'='1"));
 			Assert.Null(handler.FindChapter("Roads' or '1'='1"));
 		}

@@ -6,6 +6,7 @@ Public Class DocumentManagerWordManager
     Dim LastBM As String
     Dim BookMarkNo As Integer
     Dim CurrentDoc As String
+    Dim CurrentLocation As String
 
 
     Function OpenDocument(ByVal Location As String) As Boolean
@@ -22,9 +23,9 @@ Public Class DocumentManagerWordManager
             oDoc.Close(u)
             oWord.Visible = False
 
-            ' Drops the last three characters of the file name and appends "rtf", so
+            ' Drops the last three characters of the open document's path and appends "rtf", so
             ' "Plan.doc" becomes "Plan.rtf". This assumes a three-letter extension.
-            NewLocation = CurrentDoc.Substring(0, CurrentDoc.Length - 3)
+            NewLocation = CurrentLocation.Substring(0, CurrentLocation.Length - 3)
             NewLocation = NewLocation & "rtf"
             If IO.File.Exists(NewLocation) Then IO.File.Delete(NewLocation)
             BookMarkNo = 0
@@ -57,6 +58,7 @@ Public Class DocumentManagerWordManager
             Next
             UnformatedTest = Location.Split("\")
             CurrentDoc = UnformatedTest(UnformatedTest.Length - 1)
+            CurrentLocation = Location
             oWord.Visible = False
 
         Catch
@@ -77,7 +79,8 @@ Public Class DocumentManagerWordManager
         Dim directoryInfo As System.IO.DirectoryInfo = New System.IO.DirectoryInfo("C:\\Documents and Settings\\User.WORKSTATION\\My Documents\\Planning Board")
         Dim Location As String
         Dim SearchBook As Object
-        ' Each matching file replaces oDoc, so afterwards oDoc is the last file processed.
+        ' Each matching file replaces oDoc and is closed once saved, so afterwards oDoc is the last
+        ' file processed.
         For Each fsiFSinfo In directoryInfo.GetFiles("*.Doc")
             Location = ("C:\\Documents and Settings\User.WORKSTATION\My Documents\Planning Board")
             oDoc = oWord.Documents.Open(fsiFSinfo.FullName)
@@ -89,6 +92,7 @@ Public Class DocumentManagerWordManager
 
             'save document
             oDoc.save()
+            oDoc.Close(False)
         Next
     End Function
     Function CreateBookMark(ByVal BookMark As String) As Boolean
@@ -149,6 +153,7 @@ Public Class DocumentManagerWordManager
 
         If oDoc1.Find.Found Then
             oDoc1.Select()
+            GetSelectedRange = oDoc1.Text
         End If
 
     End Function
@@ -156,12 +161,12 @@ Public Class DocumentManagerWordManager
     Function Save() As Boolean
 
         oDoc.Save()
-
+        Save = True
 
     End Function
 
 
-    Function FindBookMark(ByVal CurrentBookMark As String, ByVal FoundInt As Integer) As String
+    Function FindBookMark(ByVal CurrentBookMark As String, ByRef FoundInt As Integer) As String
         Dim isBookMark As Object
         If Not oDoc Is Nothing Then
             Try
@@ -211,6 +216,7 @@ Public Class DocumentManagerWordManager
             isInstalled = False
         Else
             isInstalled = True
+            RegistryWord.Close()
 
         End If
     End Function

@@ -47,16 +47,21 @@ Public Class DocumentManagerWordManagerTests
 
     <Fact>
     Public Sub OpenDocumentWritesTheRtfCopyAndContinuesTheBookmarkNumbers()
-        Dim Location As String = MakeDocument("plan.doc", "alpha beta gamma", "BM3=alpha", "BM7=gamma", "Note=beta")
+        Directory.CreateDirectory(Path.Combine(Folder, "docs"))
+        Dim Location As String = MakeDocument("docs\plan.doc", "alpha beta gamma", "BM3=alpha", "BM7=gamma", "Note=beta")
         Dim Manager As New DocumentManagerWordManager()
 
         Assert.True(Manager.OpenDocument(Location))
 
         Assert.Equal("plan.doc", Manager.CurrentDocument)
-        Assert.StartsWith("{\rtf1", File.ReadAllText(Path.Combine(Folder, "plan.rtf")))
+        Assert.StartsWith("{\rtf1", File.ReadAllText(Path.Combine(Folder, "docs", "plan.rtf")))
         Assert.Equal("BM8", Manager.BookMarkAdd())
         Assert.Equal(9, Manager.LatestBookMark)
         Assert.Equal("BM10", Manager.BookMarkAdd())
+
+        ' Opening the next document deletes the RTF copy of the one before.
+        Manager.OpenDocument(MakeDocument("next.doc", "delta"))
+        Assert.False(File.Exists(Path.Combine(Folder, "docs", "plan.rtf")))
     End Sub
 
     <Fact>
@@ -65,13 +70,15 @@ Public Class DocumentManagerWordManagerTests
         Dim Manager As New DocumentManagerWordManager()
         Manager.OpenDocument(Location)
 
-        Manager.GetSelectedRange("chosen words")
+        Assert.Equal("chosen words", Manager.GetSelectedRange("chosen words"))
         Dim Mark As String = Manager.BookMarkAdd()
-        Manager.Save()
+        Assert.True(Manager.Save())
         Manager.OpenDocument(Location)
 
+        Dim FoundAt As Integer
         Assert.Equal("BM1", Mark)
-        Assert.Equal("chosen words", Manager.FindBookMark(Mark, 0))
+        Assert.Equal("chosen words", Manager.FindBookMark(Mark, FoundAt))
+        Assert.Equal(15, FoundAt)
         Assert.Null(Manager.FindBookMark("BM2", 0))
     End Sub
 
