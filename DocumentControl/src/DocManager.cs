@@ -67,7 +67,7 @@ namespace DocumentControl
 		private System.Windows.Forms.MenuItem mnuDel;
 		private System.Windows.Forms.MenuItem menuItem6;
 		private System.Windows.Forms.MenuItem mnuExit;
-		private ClassLibrary1.DocumentManagerWordManager jt;
+		private ClassLibrary1.DocumentManagerWordManager WordManager;
 		private string Current_Selected_Node_Text;
 		private System.Windows.Forms.MenuItem menuItem7;
 		private System.Windows.Forms.MenuItem mnuLicensing;		
@@ -102,7 +102,7 @@ namespace DocumentControl
 			{
 				if(components != null)
 				{
-					jt = null;													
+					WordManager = null;													
 					components.Dispose();
 				}
 			}
@@ -540,7 +540,7 @@ namespace DocumentControl
 			BookMarkNo = BookMarkNo + 1;
 			string strBookMark ;					
 			
-			strBookMark = jt.BookMarkAdd();
+			strBookMark = WordManager.BookMarkAdd();
 			
 			XmlNode FindNode = MyDocXML.SelectSingleNode(xPath);
 			try
@@ -615,7 +615,7 @@ namespace DocumentControl
 				SelectedText = SelectedText.Substring(0,SelectedText.Length - 1);
 			}
 			
-			jt.GetSelectedRange(SelectedText);
+			WordManager.GetSelectedRange(SelectedText);
 		}
 
 		private void mnuOpen_Click(object sender, System.EventArgs e)
@@ -624,13 +624,13 @@ namespace DocumentControl
 		
 		private void DocManager_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			jt.CloseWord();
+			WordManager.CloseWord();
 		}
 
 
 		private void DocManager_Load(object sender, System.EventArgs e)
 		{
-			jt = new ClassLibrary1.DocumentManagerWordManager();
+			WordManager = new ClassLibrary1.DocumentManagerWordManager();
 			bool hasError = false;
 			DocManageXMLHandler = new galralia.XMLHandler();
 			DocManageXMLHandler.AppPath = Directory.GetCurrentDirectory();
@@ -902,7 +902,7 @@ namespace DocumentControl
 		{
 			try
 			{
-				jt.Save();
+				WordManager.Save();
 			}
 			catch(Exception)
 			{}
@@ -1223,7 +1223,7 @@ namespace DocumentControl
 				if (openFileDialog1.ShowDialog() == DialogResult.OK)
 				{
 					FileName = openFileDialog1.FileName;
-					jt.OpenDocument(FileName);	
+					WordManager.OpenDocument(FileName);	
 					// The companion text is loaded from a file beside the Word document, with the
 					// last three characters of the path replaced by "rtf". "C:\a\x.doc" becomes
 					// "C:\a\x.rtf", while "x.docx" becomes "x.drtf".
@@ -1273,7 +1273,7 @@ namespace DocumentControl
 						try
 						{
 							
-							jt.OpenDocument((string)SaveBookMark);
+							WordManager.OpenDocument((string)SaveBookMark);
 							string SaveControlDoc = (string)SaveBookMark;
 							SaveControlDoc = SaveControlDoc.Substring(0,SaveControlDoc.Length -3);
 							SaveControlDoc +="rtf";
@@ -1305,7 +1305,7 @@ namespace DocumentControl
 						// Asks Word for the bookmark's text, then finds and selects that text in the
 						// rich text box and scrolls to it.
 						int foundAt = 0;
-						object name = jt.FindBookMark(CurrentBookMark,ref foundAt);
+						object name = WordManager.FindBookMark(CurrentBookMark,ref foundAt);
 						int found = richTextBox1.Find((string)name,0,RichTextBoxFinds.None);
 						if (found != -1)
 						{
@@ -1349,7 +1349,7 @@ namespace DocumentControl
 					break;
 				case 4 :
 					this.mnuOpenWordDoc_Click(sender,ev);
-					this.Text = "Document Manager - " + jt.CurrentDocument;
+					this.Text = "Document Manager - " + WordManager.CurrentDocument;
 					break;
 				case 5 :
 					this.mnuSave_Click(sender,ev);
@@ -2055,7 +2055,7 @@ namespace DocumentControl
 			OpenPageDoc();
 			this.Cursor = Cursors.Arrow;
 			// The title shows the document Word reports as current after the page is opened.
-			this.Text = "Document Manager - " + jt.CurrentDocument;
+			this.Text = "Document Manager - " + WordManager.CurrentDocument;
 		}
 
 
@@ -2087,7 +2087,7 @@ namespace DocumentControl
 
 		private void button1_Click(object sender, System.EventArgs e)
 		{
-			jt.Clear_BookMarks();
+			WordManager.Clear_BookMarks();
 		}
 
 		private void statusBar1_PanelClick(object sender, System.Windows.Forms.StatusBarPanelClickEventArgs e)

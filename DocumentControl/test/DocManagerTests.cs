@@ -147,7 +147,7 @@ namespace DocumentControl.Tests
 		{
 			using (Session s = new Session())
 			{
-				ClassLibrary1.DocumentManagerWordManager word = (ClassLibrary1.DocumentManagerWordManager)Session.Field(s.Window, "jt");
+				ClassLibrary1.DocumentManagerWordManager word = (ClassLibrary1.DocumentManagerWordManager)Session.Field(s.Window, "WordManager");
 				s.Pick("File/Exit");
 				Assert.True(s.Window.IsDisposed);
 				Assert.Equal("Word has been closed", Record.Exception(() => word.OpenDocument(s.Doc)).Message);
