@@ -14,7 +14,7 @@ namespace DocumentControl
 		private System.Windows.Forms.TreeView treeView1;
 		private System.Windows.Forms.ImageList imageList1;
 		private System.Windows.Forms.MainMenu mainMenu1;
-		private System.Windows.Forms.MenuItem menuItem3;
+		private System.Windows.Forms.MenuItem mnuAdd;
 		private System.Windows.Forms.MenuItem mnuFile;
 		private System.Windows.Forms.MenuItem mnuOpen;
 		private System.Windows.Forms.MenuItem mnuEdit;
@@ -47,9 +47,9 @@ namespace DocumentControl
 		private System.Windows.Forms.ToolBarButton ttbPage;
 		private System.Windows.Forms.MenuItem mnuChangeName;
 		private string CurrentDoc;
-		private System.Windows.Forms.MenuItem menuItem1;
-		private System.Windows.Forms.MenuItem menuItem2;
-		private System.Windows.Forms.MenuItem menuItem4;
+		private System.Windows.Forms.MenuItem mnuHelp;
+		private System.Windows.Forms.MenuItem mnuAbout;
+		private System.Windows.Forms.MenuItem mnuDisplay;
 		private System.Windows.Forms.MenuItem mnuShowDocs;
 		private System.Windows.Forms.MenuItem mnuImport;
 		private System.Windows.Forms.MenuItem mnuInfo;
@@ -60,16 +60,16 @@ namespace DocumentControl
 		private System.Windows.Forms.MenuItem mnuOpenWordDoc;
 		private System.Windows.Forms.MenuItem mnuOpenControlDoc;
 		private System.Windows.Forms.MenuItem mnuCatagory;
-		private System.Windows.Forms.MenuItem menuItem5;
+		private System.Windows.Forms.MenuItem mnuHidden;
 		private System.Windows.Forms.MenuItem mnuCatagoryHid;
 		private System.Windows.Forms.MenuItem mnuChapterHid;
 		private System.Windows.Forms.MenuItem mnuPageHid;
 		private System.Windows.Forms.MenuItem mnuDel;
-		private System.Windows.Forms.MenuItem menuItem6;
+		private System.Windows.Forms.MenuItem mnuEditSep;
 		private System.Windows.Forms.MenuItem mnuExit;
 		private ClassLibrary1.DocumentManagerWordManager WordManager;
 		private string Current_Selected_Node_Text;
-		private System.Windows.Forms.MenuItem menuItem7;
+		private System.Windows.Forms.MenuItem mnuHelpSep;
 		private System.Windows.Forms.MenuItem mnuLicensing;		
 		private string PassingLicense;
 		private System.Windows.Forms.Splitter splitter1;
@@ -131,9 +131,9 @@ namespace DocumentControl
 			this.mnuExit = new System.Windows.Forms.MenuItem();
 			this.mnuEdit = new System.Windows.Forms.MenuItem();
 			this.mnuChangeName = new System.Windows.Forms.MenuItem();
-			this.menuItem6 = new System.Windows.Forms.MenuItem();
+			this.mnuEditSep = new System.Windows.Forms.MenuItem();
 			this.mnuDel = new System.Windows.Forms.MenuItem();
-			this.menuItem3 = new System.Windows.Forms.MenuItem();
+			this.mnuAdd = new System.Windows.Forms.MenuItem();
 			this.mnuCatagory = new System.Windows.Forms.MenuItem();
 			this.mnuChapter = new System.Windows.Forms.MenuItem();
 			this.mnuPage = new System.Windows.Forms.MenuItem();
@@ -141,14 +141,14 @@ namespace DocumentControl
 			this.mnuSep = new System.Windows.Forms.MenuItem();
 			this.mnuDelete = new System.Windows.Forms.MenuItem();
 			this.mnuOpenDoc = new System.Windows.Forms.MenuItem();
-			this.menuItem4 = new System.Windows.Forms.MenuItem();
+			this.mnuDisplay = new System.Windows.Forms.MenuItem();
 			this.mnuShowDocs = new System.Windows.Forms.MenuItem();
 			this.mnuInformation = new System.Windows.Forms.MenuItem();
-			this.menuItem1 = new System.Windows.Forms.MenuItem();
-			this.menuItem2 = new System.Windows.Forms.MenuItem();
-			this.menuItem7 = new System.Windows.Forms.MenuItem();
+			this.mnuHelp = new System.Windows.Forms.MenuItem();
+			this.mnuAbout = new System.Windows.Forms.MenuItem();
+			this.mnuHelpSep = new System.Windows.Forms.MenuItem();
 			this.mnuLicensing = new System.Windows.Forms.MenuItem();
-			this.menuItem5 = new System.Windows.Forms.MenuItem();
+			this.mnuHidden = new System.Windows.Forms.MenuItem();
 			this.mnuCatagoryHid = new System.Windows.Forms.MenuItem();
 			this.mnuChapterHid = new System.Windows.Forms.MenuItem();
 			this.mnuPageHid = new System.Windows.Forms.MenuItem();
@@ -196,10 +196,10 @@ namespace DocumentControl
 			this.mainMenu1.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
 																					  this.mnuFile,
 																					  this.mnuEdit,
-																					  this.menuItem3,
-																					  this.menuItem4,
-																					  this.menuItem1,
-																					  this.menuItem5});
+																					  this.mnuAdd,
+																					  this.mnuDisplay,
+																					  this.mnuHelp,
+																					  this.mnuHidden});
 			// 
 			// mnuFile
 			// 
@@ -262,10 +262,10 @@ namespace DocumentControl
 			this.mnuEdit.Index = 1;
 			this.mnuEdit.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
 																					this.mnuChangeName,
-																					this.menuItem6,
+																					this.mnuEditSep,
 																					this.mnuDel});
 			this.mnuEdit.Text = "&Edit";
-			this.mnuEdit.Click += new System.EventHandler(this.menuItem2_Click);
+			this.mnuEdit.Click += new System.EventHandler(this.mnuEdit_Click);
 			// 
 			// mnuChangeName
 			// 
@@ -273,10 +273,10 @@ namespace DocumentControl
 			this.mnuChangeName.Text = "C&hange Name";
 			this.mnuChangeName.Click += new System.EventHandler(this.mnuChangeName_Click);
 			// 
-			// menuItem6
+			// mnuEditSep
 			// 
-			this.menuItem6.Index = 1;
-			this.menuItem6.Text = "-";
+			this.mnuEditSep.Index = 1;
+			this.mnuEditSep.Text = "-";
 			// 
 			// mnuDel
 			// 
@@ -284,10 +284,10 @@ namespace DocumentControl
 			this.mnuDel.Text = "Delete";
 			this.mnuDel.Click += new System.EventHandler(this.mnuDelete_Click);
 			// 
-			// menuItem3
+			// mnuAdd
 			// 
-			this.menuItem3.Index = 2;
-			this.menuItem3.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
+			this.mnuAdd.Index = 2;
+			this.mnuAdd.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
 																					  this.mnuCatagory,
 																					  this.mnuChapter,
 																					  this.mnuPage,
@@ -295,7 +295,7 @@ namespace DocumentControl
 																					  this.mnuSep,
 																					  this.mnuDelete,
 																					  this.mnuOpenDoc});
-			this.menuItem3.Text = "&Add";
+			this.mnuAdd.Text = "&Add";
 			// 
 			// mnuCatagory
 			// 
@@ -338,19 +338,19 @@ namespace DocumentControl
 			this.mnuOpenDoc.Text = "O&pen Doc";
 			this.mnuOpenDoc.Click += new System.EventHandler(this.mnuOpenDoc_Click);
 			// 
-			// menuItem4
+			// mnuDisplay
 			// 
-			this.menuItem4.Index = 3;
-			this.menuItem4.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
+			this.mnuDisplay.Index = 3;
+			this.mnuDisplay.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
 																					  this.mnuShowDocs,
 																					  this.mnuInformation});
-			this.menuItem4.Text = "Display";
+			this.mnuDisplay.Text = "Display";
 			// 
 			// mnuShowDocs
 			// 
 			this.mnuShowDocs.Index = 0;
 			this.mnuShowDocs.Text = "Show Documents";
-			this.mnuShowDocs.Click += new System.EventHandler(this.menuItem5_Click);
+			this.mnuShowDocs.Click += new System.EventHandler(this.mnuShowDocs_Click);
 			// 
 			// mnuInformation
 			// 
@@ -358,25 +358,25 @@ namespace DocumentControl
 			this.mnuInformation.Text = "Show Information";
 			this.mnuInformation.Click += new System.EventHandler(this.mnuInformation_Click);
 			// 
-			// menuItem1
+			// mnuHelp
 			// 
-			this.menuItem1.Index = 4;
-			this.menuItem1.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
-																					  this.menuItem2,
-																					  this.menuItem7,
+			this.mnuHelp.Index = 4;
+			this.mnuHelp.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
+																					  this.mnuAbout,
+																					  this.mnuHelpSep,
 																					  this.mnuLicensing});
-			this.menuItem1.Text = "Help";
+			this.mnuHelp.Text = "Help";
 			// 
-			// menuItem2
+			// mnuAbout
 			// 
-			this.menuItem2.Index = 0;
-			this.menuItem2.Text = "A&bout";
-			this.menuItem2.Click += new System.EventHandler(this.menuItem2_Click_1);
+			this.mnuAbout.Index = 0;
+			this.mnuAbout.Text = "A&bout";
+			this.mnuAbout.Click += new System.EventHandler(this.mnuAbout_Click);
 			// 
-			// menuItem7
+			// mnuHelpSep
 			// 
-			this.menuItem7.Index = 1;
-			this.menuItem7.Text = "-";
+			this.mnuHelpSep.Index = 1;
+			this.mnuHelpSep.Text = "-";
 			// 
 			// mnuLicensing
 			// 
@@ -384,15 +384,15 @@ namespace DocumentControl
 			this.mnuLicensing.Text = "Licensing";
 			this.mnuLicensing.Click += new System.EventHandler(this.mnuLicensing_Click);
 			// 
-			// menuItem5
+			// mnuHidden
 			// 
-			this.menuItem5.Index = 5;
-			this.menuItem5.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
+			this.mnuHidden.Index = 5;
+			this.mnuHidden.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
 																					  this.mnuCatagoryHid,
 																					  this.mnuChapterHid,
 																					  this.mnuPageHid});
-			this.menuItem5.Text = "Hidden";
-			this.menuItem5.Visible = false;
+			this.mnuHidden.Text = "Hidden";
+			this.mnuHidden.Visible = false;
 			// 
 			// mnuCatagoryHid
 			// 
@@ -883,7 +883,7 @@ namespace DocumentControl
 		
 		
 
-		private void menuItem2_Click(object sender, System.EventArgs e)
+		private void mnuEdit_Click(object sender, System.EventArgs e)
 		{
 			
 		}
@@ -1494,7 +1494,7 @@ namespace DocumentControl
 			
 		}
 
-		private void menuItem2_Click_1(object sender, System.EventArgs e)
+		private void mnuAbout_Click(object sender, System.EventArgs e)
 		{
 			About AboutBox = new About();
 			// Shows the root element's second attribute as About text.
@@ -1503,7 +1503,7 @@ namespace DocumentControl
 			return;
 		}
 
-		private void menuItem5_Click(object sender, System.EventArgs e)
+		private void mnuShowDocs_Click(object sender, System.EventArgs e)
 		{
 			XmlNode nodeToExplode;
 			ListOfDocs ExplodedNode = new ListOfDocs();
@@ -1768,7 +1768,7 @@ namespace DocumentControl
 					popUpMenu.MenuItems.Add(this.mnuCatagoryHid);
 					this.mnuPage.Enabled = false;
 					this.mnuChapter.Enabled = false;
-					this.menuItem3.MenuItems[0].Enabled = true;
+					this.mnuAdd.MenuItems[0].Enabled = true;
 					this.mnuInfo.Enabled = false;
 					this.mnuChapter.Enabled = false;
 					popUpMenu.MenuItems.Add(this.mnuSep);
@@ -1776,8 +1776,8 @@ namespace DocumentControl
 				case 1 :
 					popUpMenu.MenuItems.Clear();
 					this.mnuChapter.Enabled = true;
-					this.menuItem3.MenuItems[0].Enabled = false;
-					this.menuItem3.MenuItems[1].Enabled = true;
+					this.mnuAdd.MenuItems[0].Enabled = false;
+					this.mnuAdd.MenuItems[1].Enabled = true;
 					this.mnuPage.Enabled = false;
 					this.mnuCatagory.Enabled = false;
 					popUpMenu.MenuItems.Add(this.mnuSep);
@@ -1796,7 +1796,7 @@ namespace DocumentControl
 					break;
 				case 2 :
 					popUpMenu.MenuItems.Clear();
-					this.menuItem3.MenuItems[2].Enabled = true;
+					this.mnuAdd.MenuItems[2].Enabled = true;
 					this.mnuPage.Enabled = true;
 					this.mnuChapter.Enabled = false;
 					this.mnuCatagory.Enabled = false;
@@ -1821,21 +1821,21 @@ namespace DocumentControl
 					popUpMenu.MenuItems.Add(this.mnuOpenDoc);
 					this.mnuInfo.Enabled = false;
 					this.mnuPage.Enabled = false;
-					this.menuItem3.MenuItems[3].Enabled = false;
-					this.menuItem3.MenuItems[2].Enabled = false;
+					this.mnuAdd.MenuItems[3].Enabled = false;
+					this.mnuAdd.MenuItems[2].Enabled = false;
 					this.ttbPage.Enabled = false;
 					break;
 				case 9 :
 					popUpMenu.MenuItems.Clear();
 					popUpMenu.MenuItems.Add(this.mnuPageHid);
-					this.menuItem3.MenuItems[2].Enabled = true;
+					this.mnuAdd.MenuItems[2].Enabled = true;
 					this.mnuPage.Enabled = true;
 					this.mnuChapter.Enabled = false;
 					this.mnuCatagory.Enabled = false;
 					popUpMenu.MenuItems.Add(this.mnuSep);
 					popUpMenu.MenuItems.Add(this.mnuDelete);
 					popUpMenu.MenuItems.Add(this.mnuOpenDoc);
-					this.menuItem3.MenuItems[2].Enabled = false;
+					this.mnuAdd.MenuItems[2].Enabled = false;
 					if (CurrentDoc == null)
 					{
 						this.mnuPage.Enabled = false;
@@ -1849,8 +1849,8 @@ namespace DocumentControl
 					popUpMenu.MenuItems.Clear();
 					popUpMenu.MenuItems.Add(this.mnuChapterHid);
 					this.mnuChapter.Enabled = true;
-					this.menuItem3.MenuItems[0].Enabled = false;
-					this.menuItem3.MenuItems[1].Enabled = true;
+					this.mnuAdd.MenuItems[0].Enabled = false;
+					this.mnuAdd.MenuItems[1].Enabled = true;
 					this.mnuPage.Enabled = false;
 					this.mnuCatagory.Enabled = false;
 					popUpMenu.MenuItems.Add(this.mnuSep);
