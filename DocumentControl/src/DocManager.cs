@@ -532,7 +532,6 @@ namespace DocumentControl
 
 		private void btnAdd_Click(object sender, System.EventArgs e)
 		{
-			object Nothing = System.Reflection.Missing.Value;
 			// Looks up the chapter by the text of the node saved in PageNode by mnuPage_Click. If
 			// two books hold chapters with the same name, the first match in document order is
 			// used.
@@ -589,8 +588,7 @@ namespace DocumentControl
 			}
 			catch (Exception e1)
 			{
-				string errorMsg = e1.Message;
-				MessageBox.Show(errorMsg,"Error",MessageBoxButtons.OK,MessageBoxIcon.Error);
+				MessageBox.Show(e1.Message,"Error",MessageBoxButtons.OK,MessageBoxIcon.Error);
 			}								   
 	  
 		}
@@ -835,12 +833,9 @@ namespace DocumentControl
 					break;
 				case "Chapter":
 					int graphNum = 0;
-					string []test_str = {"",""};
 					foreach (XmlAttribute attr in workNode.Attributes)
 					{
-						test_str[0] = attr.Name;
-						test_str[1] = attr.Value;
-						if (test_str[0] != "ChapterName")
+						if (attr.Name != "ChapterName")
 						{
 							graphNum++;
 						}
@@ -915,9 +910,8 @@ namespace DocumentControl
 		{
 			TreeNode Book_Selected_Node = treeView1.SelectedNode;
 			string xPath = "//Books/Book[attribute::BookName = " + DocManageXMLHandler.XPathLiteral(Book_Selected_Node.Text) + "]";
-			TreeNode listNode = treeView1.SelectedNode;
 
-			if (CheckTreePosition(2,listNode))
+			if (CheckTreePosition(2,Book_Selected_Node))
 			{
 				InBox inbox1 = new InBox();
 				btnAddSub_Click(sender,e);
@@ -932,8 +926,6 @@ namespace DocumentControl
 						XmlNode FindNode = MyDocXML.SelectSingleNode(xPath);
 						if (FindNode != null)
 						{
-
-							xPath = "/Chapter[attribute::ChapterName = " + DocManageXMLHandler.XPathLiteral(xChapterName) + "]";
 							XmlNode ChapNode = DocManageXMLHandler.FindChapter(xChapterName);
 							if (ChapNode == null)
 							{
@@ -1169,7 +1161,6 @@ namespace DocumentControl
 							// the bookmark taken from the Tag on selection.
 							xPath = "//Page[attribute::PageNameDelete = " + DocManageXMLHandler.XPathLiteral(treeView1.SelectedNode.Text+ xPageName) + "]";
 							PageDel = ChildToDel.SelectSingleNode(xPath);
-							ParentOfNode = ChildToDel.ParentNode;
 							ChildToDel.RemoveChild(PageDel);						
 							treeView1.SelectedNode.Remove();
 						}
@@ -1258,7 +1249,6 @@ namespace DocumentControl
 
 		private void OpenPageDoc()
 		{
-			object SaveBookMark = CurrentBookLoc;
 			bool hadError = false;
 
 			if (treeView1.SelectedNode.ImageIndex == 3)
@@ -1273,8 +1263,8 @@ namespace DocumentControl
 						try
 						{
 							
-							WordManager.OpenDocument((string)SaveBookMark);
-							string SaveControlDoc = (string)SaveBookMark;
+							WordManager.OpenDocument(CurrentBookLoc);
+							string SaveControlDoc = CurrentBookLoc;
 							SaveControlDoc = SaveControlDoc.Substring(0,SaveControlDoc.Length -3);
 							SaveControlDoc +="rtf";
 							
@@ -1305,11 +1295,11 @@ namespace DocumentControl
 						// Asks Word for the bookmark's text, then finds and selects that text in the
 						// rich text box and scrolls to it.
 						int foundAt = 0;
-						object name = WordManager.FindBookMark(CurrentBookMark,ref foundAt);
-						int found = richTextBox1.Find((string)name,0,RichTextBoxFinds.None);
+						string name = WordManager.FindBookMark(CurrentBookMark,ref foundAt);
+						int found = richTextBox1.Find(name,0,RichTextBoxFinds.None);
 						if (found != -1)
 						{
-							richTextBox1.Select(found,((string)name).Length);
+							richTextBox1.Select(found,name.Length);
 						}
 						this.richTextBox1.Focus();
 						this.richTextBox1.ScrollToCaret();
@@ -1331,13 +1321,10 @@ namespace DocumentControl
 
 		private void toolBar1_ButtonClick(object sender, System.Windows.Forms.ToolBarButtonClickEventArgs e)
 		{
-			
-			ToolBarButton clickedButton = e.Button;
 			// Toolbar buttons are told apart by image index: 2 adds a chapter, 3 adds a page, 4
 			// opens a Word document, and 5 saves.
-			int x = clickedButton.ImageIndex;
 			EventArgs ev = new EventArgs();
-			switch (x)
+			switch (e.Button.ImageIndex)
 			{
 				case 2 :
 					btnAddSub_Click(sender,ev);
@@ -1370,7 +1357,6 @@ namespace DocumentControl
 				// reported and counted as "no duplicate".
 				foreach(XmlNode check_NewNodeName in NodeAddedTo)
 				{
-					string checkName = check_NewNodeName.Attributes[0].Value;
 					if (check_NewNodeName.Attributes[0].Value == NewNodeName)
 					{
 						return true;
@@ -1421,57 +1407,45 @@ namespace DocumentControl
 		private void SaveTreeNodesAsXML()
 		{
 
-			StringWriter sw = new StringWriter();
-
 			string path = "DocManage.idm";
 			TextWriter textWriter = new StreamWriter(path);
 
 			XmlTextWriter xmlWriter = new XmlTextWriter(textWriter);
 			xmlWriter.WriteStartDocument(true);
-			
-			XmlDocument doc = new XmlDocument();
-			XmlDeclaration xmldecl;
-			xmldecl = doc.CreateXmlDeclaration("1.0",null,"yes");
-			doc.PrependChild(xmldecl);
-			                		
+
 			// Start the root element
 			xmlWriter.WriteStartElement("CT","All_Documents","JRT");
 			xmlWriter.WriteAttributeString("AllDir","All Documents");
 			xmlWriter.WriteAttributeString("Version","1.0");
 
 			// Start the BOOK element
-			string writeThis = "Books";
-			xmlWriter.WriteStartElement(writeThis);
+			xmlWriter.WriteStartElement("Books");
 			// Process the Nodes Collection of TreeView1
 			foreach (TreeNode specialbooks in treeView1.Nodes)
 			{
 				foreach (TreeNode catagoryNode in specialbooks.Nodes)
 				{
 
-					writeThis = "Book";
-					xmlWriter.WriteStartElement(writeThis);
+					xmlWriter.WriteStartElement("Book");
 					xmlWriter.WriteAttributeString("BookName",catagoryNode.Text);
 				
 
 					foreach (TreeNode chapterNode in catagoryNode.Nodes)
 					{
-						writeThis = "Chapter";
-						xmlWriter.WriteStartElement(writeThis); 
+						xmlWriter.WriteStartElement("Chapter"); 
 						xmlWriter.WriteAttributeString("ChapterName",chapterNode.Text);
 					
 						foreach (TreeNode pageNode in chapterNode.Nodes)
 						{
-							writeThis = "Page";
-							xmlWriter.WriteStartElement(writeThis);
+							xmlWriter.WriteStartElement("Page");
 							xmlWriter.WriteAttributeString("PageName",pageNode.Text);
 
 							string Node_Tag = (string)pageNode.Tag;
-							char [] split_char = ";".ToCharArray();
 							string strBookMark = "";
 							string strDocPath = "";
 							if (Node_Tag != null)
 							{
-								string[] splitPath = Node_Tag.Split(split_char[0]);
+								string[] splitPath = Node_Tag.Split(';');
 								// Index 1 is the bookmark and index 0 is the path, matching the
 								// "path;bookmark" Tag.
 								strBookMark = splitPath[1];
@@ -1498,7 +1472,7 @@ namespace DocumentControl
 		{
 			About AboutBox = new About();
 			// Shows the root element's second attribute as About text.
-			AboutBox.LableString = ((XmlNode)MyDocXML.DocumentElement.Attributes[1]).Value;
+			AboutBox.LableString = MyDocXML.DocumentElement.Attributes[1].Value;
 			AboutBox.ShowDialog();
 			return;
 		}
@@ -1627,20 +1601,16 @@ namespace DocumentControl
 
 			if (openFileDialog1.ShowDialog() == DialogResult.OK)
 			{
-				string strCurrentDir = openFileDialog1.FileName;
-				
 				FileName = openFileDialog1.FileName;
 				importDoc.Load(FileName);
 
 				TreeNode Book_To_Import_To = treeView1.SelectedNode;
-				string xBooK_Import_Name = importDoc.DocumentElement.Attributes[0].Value;
 				// An exported Book may be imported only while "All Books" is selected. A Chapter
 				// is appended to the book that matches the selected node's text.
-				if (((XmlNode)importDoc.DocumentElement).Name == "Book")
+				if (importDoc.DocumentElement.Name == "Book")
 				{
 					if (Book_To_Import_To.Text == "All Books")
 					{
-						XmlNodeList ImportNodes = importDoc.DocumentElement.ChildNodes;
 						LoadBookNodes(Book_To_Import_To,importDoc);
 						XmlNode ImportBook = MyDocXML.SelectSingleNode("//Books");
 						XmlNode NodeForAdd = importDoc.FirstChild;
@@ -1655,11 +1625,10 @@ namespace DocumentControl
 				else
 				{
 					
-					if (((XmlNode)importDoc.DocumentElement).Name == "Chapter")
+					if (importDoc.DocumentElement.Name == "Chapter")
 					{						
 						try
 						{
-							XmlNodeList ImportNodes = importDoc.DocumentElement.ChildNodes;
 							LoadChapterNodes(Book_To_Import_To,importDoc);
 							XmlNode ImportChapter = DocManageXMLHandler.FindBook(Book_To_Import_To.Text);
 							XmlNode NodeForAdd1 = importDoc.FirstChild;
@@ -1685,20 +1654,16 @@ namespace DocumentControl
 		{
 			// Seeds Books with the imported book so walkTree attaches its chapters to it. The book
 			// is added to the root once the walk ends.
-			TreeNode ImportChapters = new TreeNode(NodeToImport.DocumentElement.Attributes[0].Value,2,2);
-			TreeNode ImportBooks = new TreeNode(NodeToImport.DocumentElement.Attributes[0].Value,1,1);
-			this.Books = ImportBooks;
+			this.Books = new TreeNode(NodeToImport.DocumentElement.Attributes[0].Value,1,1);
 			walkTree(NodeToImport.DocumentElement);
 			All_Documents.Nodes.Add(Books);
 			return true;
 		}
 		private bool  LoadChapterNodes(TreeNode currnode,XmlDocument NodeToImport)
 		{
-			TreeNode ImportChapters = new TreeNode(NodeToImport.DocumentElement.Attributes[0].Value,2,2);
-			TreeNode ImportBooks = new TreeNode(NodeToImport.DocumentElement.Attributes[0].Value,2,2);
 			// Seeds Chapters so the walk attaches imported pages to it. The chapter is then added
 			// under the selected node.
-			this.Chapters = ImportChapters;
+			this.Chapters = new TreeNode(NodeToImport.DocumentElement.Attributes[0].Value,2,2);
 			walkTree(NodeToImport.DocumentElement);
 			currnode.Nodes.Add(Chapters);
 			return true;
@@ -1963,7 +1928,6 @@ namespace DocumentControl
 
 		private void treeView1_MouseHover(object sender, System.EventArgs e)
 		{
-			TreeNode test_doc = treeView1.SelectedNode;
 		}
 
 		private void treeView1_TextChanged(object sender, System.EventArgs e)
@@ -1979,10 +1943,9 @@ namespace DocumentControl
 			this.Current_Selected_Node_Text = treeView1.SelectedNode.Text;
 			SetUpMenus(treeView1.SelectedNode);
 			string Node_Tag = (string)treeView1.SelectedNode.Tag;
-			char [] split_char = ";".ToCharArray();
 			if (Node_Tag != null)
 			{
-				string[] splitPath = Node_Tag.Split(split_char[0]);
+				string[] splitPath = Node_Tag.Split(';');
 				this.CurrentBookMark = splitPath[1];
 				this.CurrentBookLoc = splitPath[0];
 			}
@@ -2040,10 +2003,9 @@ namespace DocumentControl
 		{
 			SetUpMenus(treeView1.SelectedNode);
 			string Node_Tag = (string)treeView1.SelectedNode.Tag;
-			char [] split_char = ";".ToCharArray();
 			if (Node_Tag != null)
 			{
-				string[] splitPath = Node_Tag.Split(split_char[0]);
+				string[] splitPath = Node_Tag.Split(';');
 				this.CurrentBookMark = splitPath[1];
 				this.CurrentBookLoc = splitPath[0];
 			}
