@@ -10,17 +10,16 @@ Public Class DocumentManagerWordManager
 
 
     Function OpenDocument(ByVal Location As String) As Boolean
-        Dim isBookMark As Object
+        Dim oBookMark As Object
         Dim counter As String
-        Dim UnformatedTest() As String
-        Dim u As Object = True
+        Dim PathParts() As String
 
         ' On the first call there is no open document, so this block fails and is skipped
         ' silently.
         Try
             Dim NewLocation As String
 
-            oDoc.Close(u)
+            oDoc.Close(True)
             oWord.Visible = False
 
             ' Drops the last three characters of the open document's path and appends "rtf", so
@@ -49,15 +48,15 @@ Public Class DocumentManagerWordManager
             ' Sets the counter to the highest "BM" number, so BM3 and BM7 give 7 and the next
             ' added bookmark is BM8. A non-numeric suffix after "BM" throws here and is
             ' re-raised below.
-            For Each isBookMark In oDoc.Bookmarks
-                If isBookMark.Name.StartsWith("BM") Then
-                    LastBM = (isBookMark.Name.Substring(2, isBookMark.Name.Length - 2))
+            For Each oBookMark In oDoc.Bookmarks
+                If oBookMark.Name.StartsWith("BM") Then
+                    LastBM = (oBookMark.Name.Substring(2, oBookMark.Name.Length - 2))
                     counter = Convert.ToInt32(LastBM)
                     If counter > BookMarkNo Then BookMarkNo = counter
                 End If
             Next
-            UnformatedTest = Location.Split("\")
-            CurrentDoc = UnformatedTest(UnformatedTest.Length - 1)
+            PathParts = Location.Split("\")
+            CurrentDoc = PathParts(PathParts.Length - 1)
             CurrentLocation = Location
             oWord.Visible = False
 
@@ -77,17 +76,15 @@ Public Class DocumentManagerWordManager
     Function Clear_BookMarks() As Boolean
         Dim fsiFSinfo As System.IO.FileSystemInfo
         Dim directoryInfo As System.IO.DirectoryInfo = New System.IO.DirectoryInfo("C:\\Documents and Settings\\User.WORKSTATION\\My Documents\\Planning Board")
-        Dim Location As String
-        Dim SearchBook As Object
+        Dim oBookMark As Object
         ' Each matching file replaces oDoc and is closed once saved, so afterwards oDoc is the last
         ' file processed.
         For Each fsiFSinfo In directoryInfo.GetFiles("*.Doc")
-            Location = ("C:\\Documents and Settings\User.WORKSTATION\My Documents\Planning Board")
             oDoc = oWord.Documents.Open(fsiFSinfo.FullName)
 
             'search through all book marks and delete
-            For Each SearchBook In oDoc.Bookmarks
-                SearchBook.delete()
+            For Each oBookMark In oDoc.Bookmarks
+                oBookMark.delete()
             Next
 
             'save document
@@ -135,25 +132,25 @@ Public Class DocumentManagerWordManager
 
     Function GetSelectedRange(ByVal SelectedText As String) As String
         Dim FoundInt As Integer
-        Dim oDoc1 As Object
+        Dim oRange As Object
         Dim oSel As Object
         Dim FindObj As Object
         FindObj = oDoc.Range.Find
         FindObj.Highlight = 1
-        oDoc1 = oWord.ActiveDocument.Content
+        oRange = oWord.ActiveDocument.Content
         FindObj.Execute(SelectedText)
         oWord.ActiveDocument.Content.Find.Text = SelectedText
         oWord.ActiveDocument.Content.Find.Forward = True
 
         ' When Find.Execute succeeds on a Range, the range is redefined to the match, and
         ' Select then selects that text.
-        oDoc1.Find.Execute(SelectedText)
+        oRange.Find.Execute(SelectedText)
         oSel = oWord.Selection
         FoundInt = oSel.Start
 
-        If oDoc1.Find.Found Then
-            oDoc1.Select()
-            GetSelectedRange = oDoc1.Text
+        If oRange.Find.Found Then
+            oRange.Select()
+            GetSelectedRange = oRange.Text
         End If
 
     End Function
@@ -167,16 +164,16 @@ Public Class DocumentManagerWordManager
 
 
     Function FindBookMark(ByVal CurrentBookMark As String, ByRef FoundInt As Integer) As String
-        Dim isBookMark As Object
+        Dim oBookMark As Object
         If Not oDoc Is Nothing Then
             Try
-                For Each isBookMark In oDoc.Bookmarks
+                For Each oBookMark In oDoc.Bookmarks
                     ' Bookmark names are unique in a document. If none matches, the function
                     ' returns Nothing.
-                    If isBookMark.Name = CurrentBookMark Then
-                        isBookMark.Select()
-                        FindBookMark = isBookMark.range.text
-                        FoundInt = isBookMark.start
+                    If oBookMark.Name = CurrentBookMark Then
+                        oBookMark.Select()
+                        FindBookMark = oBookMark.range.text
+                        FoundInt = oBookMark.start
                     End If
                 Next
             Catch
@@ -196,7 +193,7 @@ Public Class DocumentManagerWordManager
     End Function
     Function isInstalled(ByVal App As MSApplications)
         Dim RegistryCM As RegistryKey
-        Dim RegistryWord As RegistryKey
+        Dim RegistryApp As RegistryKey
         Dim MSString As String = "Word.Application"
 
         Select Case App
@@ -211,12 +208,12 @@ Public Class DocumentManagerWordManager
         RegistryCM = Registry.ClassesRoot
         ' The application counts as installed when its ProgID key exists under
         ' HKEY_CLASSES_ROOT.
-        RegistryWord = RegistryCM.OpenSubKey(MSString)
-        If RegistryWord Is Nothing Then
+        RegistryApp = RegistryCM.OpenSubKey(MSString)
+        If RegistryApp Is Nothing Then
             isInstalled = False
         Else
             isInstalled = True
-            RegistryWord.Close()
+            RegistryApp.Close()
 
         End If
     End Function
