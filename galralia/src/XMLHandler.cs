@@ -10,7 +10,7 @@ using System.Xml;
 namespace galralia
 {
 	/// <summary>
-	/// Summary description for clsXMLHandler.
+	/// Summary description for XMLHandler.
 	/// </summary>
 	public class XMLHandler
 	{
@@ -102,7 +102,7 @@ namespace galralia
         /// </summary>
         /// <param name="NodeToUse">
         /// The Node that has the correct information to produce this new node
-        /// It is a Page Node
+        /// It is a Chapter Node
         /// </param>
         /// <returns>The created new chapter tag</returns>
         public XmlNode CreateNewChapter(XmlNode NodeToUse)
@@ -110,13 +110,13 @@ namespace galralia
             //I am not going to transfer the data but rather bracket a nice new piece of data
             XmlElement NewChapterTag = localXMLDoc.CreateElement("Chapter");
 
-            XmlAttribute NewChapterTag_ChapterName;
+            XmlAttribute NewChapterTag_Attribute;
             //Setup the Attribute of the new Chapter tag
-            foreach(XmlAttribute curPageattribute in NodeToUse.Attributes)
+            foreach(XmlAttribute curChapterAttribute in NodeToUse.Attributes)
             {
-                NewChapterTag_ChapterName = localXMLDoc.CreateAttribute(curPageattribute.Name);
-                NewChapterTag_ChapterName.Value = curPageattribute.Value;
-                NewChapterTag.Attributes.Append(NewChapterTag_ChapterName);
+                NewChapterTag_Attribute = localXMLDoc.CreateAttribute(curChapterAttribute.Name);
+                NewChapterTag_Attribute.Value = curChapterAttribute.Value;
+                NewChapterTag.Attributes.Append(NewChapterTag_Attribute);
             }
 
             //Sets up the Pages
