@@ -8,7 +8,7 @@ using Xunit;
 namespace DocumentControl.Tests
 {
 	/// <summary>
-	/// One test a job of the main window, then the error paths it checks for.
+	/// One test for each thing the main window does, then the error paths it checks for.
 	/// </summary>
 	public class DocManagerTests
 	{
